@@ -11,7 +11,7 @@ ROOT=$PWD
 RUN=$ROOT/.run
 PORT=${PORT:-8080}
 FCGI_PORT=${FCGI_PORT:-9000}
-PACKAGES="postgresql mono-devel mono-fastcgi-server4 nginx-light binutils-mingw-w64-x86-64 libjs-jquery libjs-jquery-ui"
+PACKAGES="curl postgresql mono-devel mono-fastcgi-server4 nginx-light binutils-mingw-w64-x86-64 libjs-jquery libjs-jquery-ui"
 export PGPASSWORD=emr
 
 install() {
@@ -32,7 +32,7 @@ database() { # $1 = fresh: drop and seed again
   local sql="su postgres -c"
   $sql "psql -tAc \"SELECT 1 FROM pg_roles WHERE rolname = 'emr'\"" | grep -q 1 ||
     $sql "psql -qc \"CREATE ROLE emr LOGIN PASSWORD 'emr'\""
-  [ "${1:-}" = fresh ] && $sql "dropdb --if-exists emr"
+  [ "${1:-}" = fresh ] && $sql "dropdb --if-exists --force emr"
   $sql "psql -tAc \"SELECT 1 FROM pg_database WHERE datname = 'emr'\"" | grep -q 1 || $sql "createdb -O emr emr"
   if ! psql -h 127.0.0.1 -U emr -d emr -tAc "SELECT to_regclass('doctors')" | grep -q doctors; then
     psql -q -h 127.0.0.1 -U emr -d emr -v ON_ERROR_STOP=1 -f db/schema.sql -f db/seed.sql
@@ -69,9 +69,9 @@ case "${1:-}" in
   test)
     install; database fresh; build; serve
     dotnet build -nologo -v q tests/Tests.vbproj
-    runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3" -name xunit.console.exe -path '*net48*' | head -n 1)
+    runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3" -path '*/net48/xunit.console.exe' | head -n 1)
     set +e
-    SITE_URL="http://127.0.0.1:$PORT" mono "$runner" tests/bin/Tests.dll -parallel none -noshadow | tee "$RUN/tests.log"
+    SITE_URL="http://127.0.0.1:$PORT" mono "$runner" tests/bin/Tests.dll -parallel none -appdomains required | tee "$RUN/tests.log"
     status=${PIPESTATUS[0]}
     sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$RUN/tests.log" |
       awk '{print "tests: " ($1 - $2 - $3 - $4) " passed, " ($2 + $3) " failed, " $4 " skipped"}'

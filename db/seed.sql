@@ -39,7 +39,8 @@ INSERT INTO consultation VALUES
   (1, 'IP', 'PT1001', 'IP1990', 'D001', '2026-06-05', '1', '1', 'Poorly controlled BP on admission', 'ADMIN'),
   (2, 'IP', 'PT1001', 'IP2001', 'D002', '2026-12-01', '1', '1', 'Cough and fever for 3 days', 'ADMIN'),
   (3, 'OP', 'PT1002', 'OP3001', 'D001', '2026-10-01', '1', '1', NULL, 'ADMIN'),
-  (4, 'OP', 'PT1002', 'OP3002', 'D001', '2026-11-15', '1', '1', 'Wheeze on exertion', 'ADMIN');
+  (4, 'OP', 'PT1002', 'OP3002', 'D001', '2026-11-15', '1', '1', 'Wheeze on exertion', 'ADMIN'),
+  (5, 'OP', 'PT1002', 'OP2950', 'D002', '2026-09-20', '1', '1', 'Seasonal allergic rhinitis', 'ADMIN');
 SELECT setval('consultation_opn_key_seq', 100);
 
 INSERT INTO consultation_icd VALUES
