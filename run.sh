@@ -61,7 +61,7 @@ serve() {
     curl -s -o /dev/null "http://127.0.0.1:$PORT/Login.aspx" && break
     sleep 1
   done
-  echo "Site: http://127.0.0.1:$PORT/EMR/IPDiagnosis.aspx?Pt_No=PT1001&IpNo=IP2001&DoCode=D001&Admitdate=01/12/2026&CvSlno=1&TrSlno=1&Cmodule=EMR"
+  echo "Sign in and open the page: http://127.0.0.1:$PORT/Login.aspx?UserCode=ADMIN&UserName=Admin&HoCode=H01&ReturnUrl=%2FEMR%2FIPDiagnosis.aspx%3FPt_No%3DPT1001%26IpNo%3DIP2001%26DoCode%3DD001%26Admitdate%3D01%2F12%2F2026%26CvSlno%3D1%26TrSlno%3D1%26Cmodule%3DEMR"
 }
 
 case "${1:-}" in
