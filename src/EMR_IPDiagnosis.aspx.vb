@@ -111,9 +111,7 @@ Partial Class EMR_IPDiagnosis
                     NewRow("Removed") = CType(.Items(i).FindControl("hdnRemoved"), HtmlInputHidden).Value
                     NewRow("UserCode") = CType(.Items(i).FindControl("hdnUserCode"), HtmlInputHidden).Value
                     NewRow("IcdExcluded") = CType(.Items(i).FindControl("hdnICDExcluded"), HtmlInputHidden).Value
-                    If NewRow("Removed") <> "True" Then
-                        ItemSubTable.Rows.Add(NewRow)
-                    End If
+                    ItemSubTable.Rows.Add(NewRow)
                 Next
             End With
 
@@ -123,7 +121,7 @@ Partial Class EMR_IPDiagnosis
                 For i As Integer = 0 To .Items.Count - 1
                     If bAllItems Or CType(.Items(i).FindControl("chkSelect"), HtmlInputCheckBox).Checked = True Then
                         iSelected = iSelected + 1
-                        If ItemSubTable.Select("ICD_CODE='" & CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value & "'").Count = 0 Then
+                        If ItemSubTable.Select("ICD_CODE='" & CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value & "' AND Removed<>'True'").Count = 0 Then
                             NewRow = ItemSubTable.NewRow
                             iCount = iCount + 1
                             NewRow("SlNo") = iCount
@@ -336,7 +334,7 @@ Partial Class EMR_IPDiagnosis
                             End If
                             NewRow("IcdExcluded") = CType(.Items(i).FindControl("hdnICDExcluded"), HtmlInputHidden).Value
 
-                            If NewRow("ICD_LEVEL") = 1 Then iCountPrnDiag = iCountPrnDiag + 1
+                            If NewRow("ICD_LEVEL") = 1 And CType(.Items(i).FindControl("hdnRemoved"), HtmlInputHidden).Value <> "True" Then iCountPrnDiag = iCountPrnDiag + 1
                             If iCountPrnDiag > 1 Then
                                 RunScript("ShowError('Warning','You can choose only one diagnosis as Principal');", False)
                                 CType(.Items(i).FindControl("cmbLevel"), HtmlSelect).Focus()
@@ -356,7 +354,7 @@ Partial Class EMR_IPDiagnosis
                             If hdnExclueICDVerified.Value = "N" Then
                                 Session("RptrItemSel_ExcICDAdd_Source") = source
                                 Session("RptrItemSel_ExcICDAdd_EventArg") = e
-                                gencal.RunScript(Me, "ShowExcludedICDValidate('" & CType(vFooterItem.FindControl("txtICD"), HtmlInputText).Value & " : " & CType(vFooterItem.FindControl("txtDiagnosis"), HtmlInputText).Value & "')", False)
+                                gencal.RunScript(Me, "ShowExcludedICDValidate('" & HttpUtility.JavaScriptStringEncode(CType(vFooterItem.FindControl("txtICD"), HtmlInputText).Value & " : " & CType(vFooterItem.FindControl("txtDiagnosis"), HtmlInputText).Value) & "')", False)
                                 Exit Sub
                             Else
                                 hdnExclueICDVerified.Value = "N"
@@ -366,7 +364,7 @@ Partial Class EMR_IPDiagnosis
                         If dtItemSubTable.Select("SlNo='" & CType(vFooterItem.FindControl("hidFooterItemslno"), HtmlInputHidden).Value & "'").Count <> 0 And hdnMode.Value = "E" Then
                             NewRow = dtItemSubTable.Select("SlNo='" & CType(vFooterItem.FindControl("hidFooterItemslno"), HtmlInputHidden).Value & "'").FirstOrDefault
                             chksave = "E"
-                        ElseIf dtItemSubTable.Select("ICD_CODE='" & CType(vFooterItem.FindControl("txtICD"), HtmlInputText).Value & "'").Count = 0 Then 'If item not exists then add new row
+                        ElseIf dtItemSubTable.Select("ICD_CODE='" & CType(vFooterItem.FindControl("txtICD"), HtmlInputText).Value & "' AND Removed<>'True'").Count = 0 Then 'If item not exists then add new row
                             NewRow = dtItemSubTable.NewRow
                             idx += 1
                             NewRow("SlNo") = idx
@@ -415,7 +413,7 @@ Partial Class EMR_IPDiagnosis
 
                         dtItemSubTable.AcceptChanges()
 
-                        If dtItemSubTable.Select("ICD_LEVEL=1").Count > 1 Then
+                        If dtItemSubTable.Select("ICD_LEVEL=1 AND Removed<>'True'").Count > 1 Then
                             RunScript("ShowError('Warning','You can choose only one diagnosis as Principal');", False)
 
                             Exit Sub
@@ -456,7 +454,7 @@ Partial Class EMR_IPDiagnosis
                             NewRow("ICD_DESC") = CType(.Items(i).FindControl("txtDiagnosis"), HtmlInputHidden).Value
                             NewRow("ICD_CODE") = CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value
                             NewRow("ICD_LEVEL") = CType(.Items(i).FindControl("txtLevel"), HtmlInputHidden).Value
-                            If NewRow("ICD_LEVEL") = 1 Then iCountPrnDiag = iCountPrnDiag + 1
+                            If NewRow("ICD_LEVEL") = 1 And NewRow("Removed") <> "True" Then iCountPrnDiag = iCountPrnDiag + 1
                             NewRow("ICD_TYPE") = CType(.Items(i).FindControl("txtType"), HtmlInputHidden).Value
                             NewRow("ICD_VERSION") = CType(.Items(i).FindControl("txtIcdVersion"), HtmlInputHidden).Value
                             NewRow("DGCAT_CODE") = CType(.Items(i).FindControl("TxtCatCode"), HtmlInputHidden).Value
@@ -574,7 +572,7 @@ Partial Class EMR_IPDiagnosis
                 Else
                     objIcdDto.Removed = False
                 End If
-                If objIcdDto.Level = 1 Then iCountPrnDiag = iCountPrnDiag + 1
+                If objIcdDto.Level = 1 And Not objIcdDto.Removed Then iCountPrnDiag = iCountPrnDiag + 1
                 If iCountPrnDiag > 1 Then
                     RunScript("ShowError('Warning','You can choose only one diagnosis as Principal');", False)
                     CType(rptItemSelection.Items(Idx).FindControl("cmbLevel"), HtmlSelect).Focus()
@@ -649,7 +647,7 @@ Partial Class EMR_IPDiagnosis
             Dim Discharged As String = objPatientDischargedb.CheckDischarge(Request("IPNo"))
             If Discharged <> "" Then
                 RunScript("ShowError('Warning','Patient Already Discharged');", False)
-                RunScript("$('#btnSave').attr('disabled', 'disabled'); ", True)
+                RunScript("$('#btSave').attr('disabled', 'disabled'); ", True)
                 Exit Sub
             End If
 
@@ -738,11 +736,11 @@ Partial Class EMR_IPDiagnosis
                                 If confirmValue = "0" Then '' in-order to prevent recursive calling for this method in second pass a value stored as 1 and passed to the method
                                     gencal.RunScript(Me, "$('#DivCon').html('');", True)
                                     sText = "<h4>Are you sure to delete diagnosis <h4>"
-                                    sText = sText + "<span>" + CType(.Items(i).FindControl("txtDiagnosis"), HtmlInputHidden).Value.Replace("'", "") + "(" + CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value + ") ? </span>"
-                                    gencal.RunScript(Me, "$('#DivCon').html('" + sText + "');", True)
+                                    sText = sText + "<span>" + HttpUtility.HtmlEncode(CType(.Items(i).FindControl("txtDiagnosis"), HtmlInputHidden).Value.Replace("'", "")) + "(" + HttpUtility.HtmlEncode(CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value) + ") ? </span>"
+                                    gencal.RunScript(Me, "$('#DivCon').html('" + HttpUtility.JavaScriptStringEncode(sText) + "');", True)
                                     gencal.RunScript(Me, "$('#dialogDelete').dialog('open');", True)
-                                    gencal.RunScript(Me, "$('#hidPrevOPNKey').val('" + slnoarray(0) + "');", True)
-                                    gencal.RunScript(Me, "$('#hidprevIcd').val('" + slnoarray(1) + "');", True)
+                                    gencal.RunScript(Me, "$('#hidPrevOPNKey').val('" + HttpUtility.JavaScriptStringEncode(slnoarray(0)) + "');", True)
+                                    gencal.RunScript(Me, "$('#hidprevIcd').val('" + HttpUtility.JavaScriptStringEncode(slnoarray(1)) + "');", True)
                                     Session("sender") = source
                                     Session("object") = e
                                     Exit Sub
@@ -771,7 +769,7 @@ Partial Class EMR_IPDiagnosis
                             subtable.Rows.Add(NewSubTableRow)
                         Next
 
-                        rptPrevDiagnosis.DataSource = subtable.Select("", "VSD_DATE")
+                        rptPrevDiagnosis.DataSource = subtable.Select()
                         rptPrevDiagnosis.DataBind()
                     End With
 
@@ -818,8 +816,9 @@ Partial Class EMR_IPDiagnosis
 
             lngOpnKey = CLng(hidPrevOPNKey.Value)
             strIcdCode = hidprevIcd.Value
+            LoadSpecificRights()
 
-            If lngOpnKey <> 0 And strIcdCode <> "" Then
+            If lngOpnKey <> 0 And strIcdCode <> "" And hdnPrevIcdDelRights.Value = "Y" Then
                 delResult = objDiagnosisBLL.DeleteDiagnosis(lngOpnKey, strIcdCode)
                 If delResult Then
 
@@ -849,6 +848,7 @@ Partial Class EMR_IPDiagnosis
         Catch ex As Exception
 
             objGenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Error','Failed to Delete Diagnosis.');", False)
 
         End Try
     End Sub

@@ -60,8 +60,8 @@ Public Class PageTests
     <Fact>
     Public Sub AnExcludedICDIsAddedOnlyWhenConfirmed()
         Dim b = New Browser().Open(Browser.Page("PT1001", "IP2001", "D001", cvSlno:="12"))
-        b.Add("F10.2", "Alcohol dependence")
-        Assert.Contains("ShowExcludedICDValidate('F10.2 : Alcohol dependence')", b.Html)
+        b.Add("F10.2", "Alcohol dependence, patient's own words")
+        Assert.Contains("ShowExcludedICDValidate('F10.2 : Alcohol dependence, patient\u0027s own words')", b.Html)
         Assert.Empty(b.Codes())
         b.Post("btnAddExcludedMeds")
         Assert.Equal({"F10.2"}, b.Codes())
@@ -89,6 +89,16 @@ Public Class PageTests
         b.Post("btSave")
         Assert.Contains("ShowSuccess();", b.Html)
         Assert.Equal("I10:11", SavedCodes("D001", "14"))
+        ' a removed Principal no longer counts: a new row, or a row set to Principal, takes its place
+        b.Post(image:=b.Row("I10", "imgDelete"))
+        b.Add("E11.9", "Type 2 diabetes mellitus", "Principal")
+        Assert.Equal({"E11.9"}, b.Codes())
+        b.Add("N18.3", "Chronic kidney disease", "Secondary").Post(image:=b.Row("E11.9", "imgDelete"))
+        b.Fields(b.Row("N18.3", "cmbLevel")) = "1"
+        b.Post("btSave")
+        Assert.Equal("N18.3:11", SavedCodes("D001", "14"))
+        b.Post(image:=b.Row("N18.3", "imgDelete")).Add("N18.3", "Chronic kidney disease", "Principal")
+        Assert.Equal({"N18.3"}, b.Codes())
     End Sub
 
     <Fact>
@@ -102,6 +112,13 @@ Public Class PageTests
         b.Post("btnRepeatAll")
         Assert.Equal(b.Codes("rptPrevDiagnosis").Distinct().Count(), b.Codes().Count)
         Assert.Equal(1, Enumerable.Count(b.Codes(), Function(c) c = "I10"))
+        ' a removed row stays removed through a repeat, so Save deletes it
+        b = New Browser().Open(Browser.Page("PT1001", "IP2001", "D001", cvSlno:="19"))
+        b.Add("N18.3", "Chronic kidney disease", "Secondary").Add("J44.1", "COPD with acute exacerbation", "Secondary").Post("btSave")
+        b.Post(image:=b.Row("N18.3", "imgDelete"))
+        b.Fields(b.Row("I10", "chkSelect", "rptPrevDiagnosis")) = "on"
+        b.Post("btnRepeatSelected").Post("btSave")
+        Assert.Equal("I10:12,J44.1:21", SavedCodes("D001", "19"))
     End Sub
 
     <Fact>
@@ -118,14 +135,19 @@ Public Class PageTests
         b.Post("btnhidItemCommand")
         Assert.Equal("K29.7:21", SavedCodes("D001", "16"))
         Assert.DoesNotContain("N39.0", b.Codes("rptPrevDiagnosis"))
+        ' without the PREVICDDELETE right there is no delete button, and a posted key deletes nothing
+        Dim d = New Browser().Open(Browser.Page("PT1001", "IP2001", "D002"), "DOCTOR1")
+        Assert.DoesNotContain("$imgRemove""", d.Html)
+        d.Fields("hidPrevOPNKey") = key
+        d.Fields("hidprevIcd") = "K29.7"
+        d.Post("btnhidItemCommand")
+        Assert.Equal("K29.7:21", SavedCodes("D001", "16"))
         ' D002 hides the message: the server fills the key and clicks the hidden button itself
         b = New Browser().Open(Browser.Page("PT1001", "IP2001", "D002"))
         b.Post(image:=b.Row("K29.7", "imgRemove", "rptPrevDiagnosis"))
         Assert.Contains("$('#btnhidItemCommand').click();", b.Html)
         b.Post("btnhidItemCommand")
         Assert.Equal("", SavedCodes("D001", "16"))
-        ' without the PREVICDDELETE right there is no delete button
-        Assert.DoesNotContain("$imgRemove""", New Browser().Open(Browser.Page("PT1001", "IP2001", "D002"), "DOCTOR1").Html)
     End Sub
 
     <Fact>
