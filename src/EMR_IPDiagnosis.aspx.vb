@@ -685,7 +685,7 @@ Partial Class EMR_IPDiagnosis
         If addScriptTag Then
             Script = "$(document).ready(function() {   " & Script & "});"
         End If
-        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), Date.Now.ToString("yyyyMMddHHmmss") & CType(Rnd(1500), String), Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), Date.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
     End Sub
 
     Protected Sub rptPrevDiagnosis_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.RepeaterCommandEventArgs) Handles rptPrevDiagnosis.ItemCommand
@@ -716,7 +716,7 @@ Partial Class EMR_IPDiagnosis
 
                     With rptPrevDiagnosis
                         subtable.Clear()
-                        Dim slnoarray As String() = CType(e.CommandArgument.ToString, String).Split(";")
+                        Dim slnoarray As String() = e.CommandArgument.ToString.Split(";")
 
                         For i As Integer = 0 To rptPrevDiagnosis.Items.Count - 1
                             sText = ""
@@ -747,7 +747,7 @@ Partial Class EMR_IPDiagnosis
                                 Else
 
                                     sText = ""
-                                    NewSubTableRow("Removed") = CType("True", String)
+                                    NewSubTableRow("Removed") = "True"
                                     hidConfirm.Value = "0" 'set hidden value as 0, to allow future operations
 
                                 End If
