@@ -496,7 +496,6 @@ Partial Class EMR_IPDiagnosis
                                     CType(vFooterItem.FindControl("hidcatCode"), HtmlInputHidden).Value = CType(rptItemSelection.Items(i).FindControl("TxtCatCode"), HtmlInputHidden).Value
 
 
-                                    Dim slno As String = CType(rptItemSelection.Items(i).FindControl("hdnItemSlno"), HtmlInputHidden).Value
                                     CType(vFooterItem.FindControl("hidFooterItemslno"), HtmlInputHidden).Value = CType(rptItemSelection.Items(i).FindControl("hdnItemSlno"), HtmlInputHidden).Value
 
 
@@ -510,7 +509,6 @@ Partial Class EMR_IPDiagnosis
 
         Catch ex As Exception
 
-            Dim _genfun As New GenFunction
             _genfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
             RunScript("ShowError('Error','Failed to Add/Remove Diagnosis.');", False)
 
@@ -628,7 +626,6 @@ Partial Class EMR_IPDiagnosis
             End If
         Catch ex As Exception
 
-            Dim _genfun As New GenFunction
             _genfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
             RunScript("ShowError('Error','Failed to Save Diagnosis.');", False)
             Return False
@@ -693,7 +690,6 @@ Partial Class EMR_IPDiagnosis
         Dim NewSubTableRow As DataRow
         Dim gencal As New GenFunction
         Dim sText As String
-        Dim confirmValue As String
         Try
             subtable.Columns.Add("VSD_DATE")
             subtable.Columns.Add("DoctorName")
@@ -709,8 +705,7 @@ Partial Class EMR_IPDiagnosis
             subtable.Columns.Add("ICD_TYPE")
             subtable.Columns.Add("Mod")
 
-            Dim PreItem As String = e.CommandName
-            Select Case PreItem
+            Select Case e.CommandName
 
                 Case "DeleteRow"
 
@@ -732,8 +727,7 @@ Partial Class EMR_IPDiagnosis
                                     RunScript("$('#btnhidItemCommand').click();", True)
                                     Exit Sub
                                 End If
-                                confirmValue = hidConfirm.Value
-                                If confirmValue = "0" Then '' in-order to prevent recursive calling for this method in second pass a value stored as 1 and passed to the method
+                                If hidConfirm.Value = "0" Then '' in-order to prevent recursive calling for this method in second pass a value stored as 1 and passed to the method
                                     gencal.RunScript(Me, "$('#DivCon').html('');", True)
                                     sText = "<h4>Are you sure to delete diagnosis <h4>"
                                     sText = sText + "<span>" + HttpUtility.HtmlEncode(CType(.Items(i).FindControl("txtDiagnosis"), HtmlInputHidden).Value.Replace("'", "")) + "(" + HttpUtility.HtmlEncode(CType(.Items(i).FindControl("txtICD"), HtmlInputHidden).Value) + ") ? </span>"
@@ -810,7 +804,6 @@ Partial Class EMR_IPDiagnosis
         dtPreviousDiagnosis = New DataTable
         Dim datVisitDate As Date
         Try
-            Dim delResult As Boolean
             Dim lngOpnKey As Long
             Dim strIcdCode As String
 
@@ -819,8 +812,7 @@ Partial Class EMR_IPDiagnosis
             LoadSpecificRights()
 
             If lngOpnKey <> 0 And strIcdCode <> "" And hdnPrevIcdDelRights.Value = "Y" Then
-                delResult = objDiagnosisBLL.DeleteDiagnosis(lngOpnKey, strIcdCode)
-                If delResult Then
+                If objDiagnosisBLL.DeleteDiagnosis(lngOpnKey, strIcdCode) Then
 
                     hidConfirm.Value = "0"
                     If objGenFun.ConvertToDate(Request("Admitdate"), datVisitDate, "dd/MM/yyyy") = False Then
@@ -868,7 +860,6 @@ Partial Class EMR_IPDiagnosis
     Private Function LoadSpecificRights() As Boolean
         Dim dtusermenu As New DataTable
         Dim drMenu As DataRow
-        Dim objGenFun As GenFunction
         Dim objMenuBO As New MenuBLL
         Try
             hdnPrevIcdDelRights.Value = "N"
@@ -884,8 +875,7 @@ Partial Class EMR_IPDiagnosis
 
             Return True
         Catch ex As Exception
-            objGenFun = New GenFunction
-            objGenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
             Return False
         End Try
 
@@ -905,7 +895,6 @@ Partial Class EMR_IPDiagnosis
                 rptPrevOtherDiag.DataBind()
             End If
         Catch ex As Exception
-            Dim _genfun As New GenFunction
             _genfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
