@@ -115,7 +115,7 @@ Partial Class EMR_IPDiagnosis
                 Next
             End With
 
-            Dim bExcludes As Boolean = False
+            Dim bAdded As Boolean = False
             Dim iSelected As Integer = 0
             With rptPrevDiagnosis
                 For i As Integer = 0 To .Items.Count - 1
@@ -148,7 +148,7 @@ Partial Class EMR_IPDiagnosis
                                 NewRow("IcdExcluded") = "N"
                             End If
                             ItemSubTable.Rows.Add(NewRow)
-                            bExcludes = True
+                            bAdded = True
                         End If
                     End If
                 Next
@@ -156,10 +156,10 @@ Partial Class EMR_IPDiagnosis
 
             ItemSubTable.AcceptChanges()
 
-            If bAllItems = False And bExcludes = False And iSelected > 0 Then
+            If bAllItems = False And bAdded = False And iSelected > 0 Then
                 gencal.RunScript(Me, "ShowError('Warning','Diagnosis already added')", False)
             End If
-            If bAllItems = False And bExcludes = False And iSelected = 0 Then
+            If bAllItems = False And bAdded = False And iSelected = 0 Then
                 gencal.RunScript(Me, "ShowError('Warning','Please select atleast one item to add')", False)
             End If
 
@@ -637,7 +637,7 @@ Partial Class EMR_IPDiagnosis
 
     End Function
 
-    Protected Sub btnSave_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.Click
+    Protected Sub btSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.Click
         Try
 
             Dim objPatientDischargedb As New IPDischargeBLL
